@@ -133,6 +133,11 @@ Public Class Form1Tests
         Assert.False(File.Exists(Saved(2)))
     End Sub
 
+    <Fact>
+    Public Sub NonDispBrowserSuppressesScriptErrors()
+        Assert.True(New Form1.NonDispBrowser().ScriptErrorsSuppressed)
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         Form.Dispose()
         Server.Close()
