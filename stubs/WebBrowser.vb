@@ -75,10 +75,11 @@ Public Class Node
     ' Loads in the background; the page shown stays until the new one has come, and Stop drops it.
     Private Async Sub Go(url As String)
         Dim ticket As New Object
-        Dim html As String
+        Dim html As String, address As Uri
         Loading = ticket
         Try
-            html = Await New WebClient With {.Encoding = Text.Encoding.UTF8}.DownloadStringTaskAsync(New Uri(url))
+            address = New Uri(url)
+            html = Await New WebClient With {.Encoding = Text.Encoding.UTF8}.DownloadStringTaskAsync(address)
         Catch
             Return
         End Try
@@ -86,7 +87,7 @@ Public Class Node
         Dim doc As New HtmlDocument()
         doc.LoadHtml(html)
         Handlers("LoadStarted").DynamicInvoke(GetTransparentProxy(), New LoadStartedEventArgs(url, ""))
-        Page = New Node(Me, doc.DocumentNode, New Uri(url))
+        Page = New Node(Me, doc.DocumentNode, address)
         Handlers("LoadFinished").DynamicInvoke(GetTransparentProxy(), New LoadFinishedEventArgs(url))
     End Sub
 End Class

@@ -31,10 +31,10 @@ Public Class Form1Tests
     Private Sub Serve()
         Do
             Dim request = Server.GetContext()
-            Dim name = request.Request.Url.AbsolutePath.Substring(1)
+            Dim name = request.Request.Url.AbsolutePath.Substring(1), file = Path.Combine(Site, name)
             If name = Slow Then Thread.Sleep(2000)
-            If File.Exists(Path.Combine(Site, name)) Then
-                Dim data = File.ReadAllBytes(Path.Combine(Site, name))
+            If IO.File.Exists(file) Then
+                Dim data = IO.File.ReadAllBytes(file)
                 request.Response.OutputStream.Write(data, 0, data.Length)
             Else
                 request.Response.StatusCode = 404
