@@ -26,11 +26,16 @@ Public Class Form1
             Next
             Me.Text = imgpass
             Dim Tstr As String = Application.StartupPath
-            Dim fname As String = System.IO.Path.GetFileName(imgpass)
-            Label1.Text = imgpass
-            ' Saves under the startup folder's "gets" subfolder, overwriting any file of the same
-            ' name, with a 1000 ms timeout and no progress dialog.
-            My.Computer.Network.DownloadFile(imgpass, Tstr + "\gets\" + fname, "", "", False, 1000, True)
+            Try
+                Dim fname As String = System.IO.Path.GetFileName(imgpass)
+                Label1.Text = imgpass
+                ' Saves under the startup folder's "gets" subfolder, overwriting any file of the same
+                ' name, with a 1000 ms timeout and no progress dialog. A picture that can't be saved
+                ' shows why in Label1, and the pages go on.
+                My.Computer.Network.DownloadFile(imgpass, Tstr + "\gets\" + fname, "", "", False, 1000, True)
+            Catch ex As Exception
+                Label1.Text = ex.Message
+            End Try
         End If
         doc = buffaweb.Document.GetElementById("nextImgLink")
         If doc IsNot Nothing Then
@@ -73,7 +78,7 @@ Public Class Form1
         buffaweb.Height = Me.Height - 250
         Label1.Width = Me.Width - 100
         Label1.Top = buffaweb.Bottom + 10
-        Label1.Height = Me.Bottom - 10
+        Label1.Height = Me.ClientSize.Height - Label1.Top - 10
     End Sub
 
     Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click

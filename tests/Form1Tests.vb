@@ -91,7 +91,7 @@ Public Class Form1Tests
         Assert.Equal(New Size(325, 250), pane.Size)
         Assert.Equal(300, label.Width)
         Assert.Equal(pane.Bottom + 10, label.Top)
-        Assert.Equal(Form.Bottom - 10, label.Height)
+        Assert.Equal(Form.ClientSize.Height - label.Top - 10, label.Height)
     End Sub
 
     <Fact>
@@ -104,6 +104,15 @@ Public Class Form1Tests
         Assert.False(File.Exists(Path.Combine(Gets, "decoy.png")))
         Assert.Equal(Root & "pic3.png", Form.Text)
         Assert.Equal(Form.Text, Form.Controls("Label1").Text)
+    End Sub
+
+    <Fact>
+    Public Sub GoGoesOnPastAPictureThatFailsToSave()
+        Slow = "pic1.png"
+        Go(Page(1, Page(2, Nothing)))
+        Pump(10, Function() File.Exists(Saved(2)))
+        Assert.False(File.Exists(Saved(1)))
+        Assert.Equal("picture 2", File.ReadAllText(Saved(2)))
     End Sub
 
     <Fact>
