@@ -25,14 +25,13 @@ Public Class Form1
                 imgpass = im.GetAttribute("src")
             Next
             Me.Text = imgpass
-            Dim Tstr As String = Application.StartupPath
             Try
                 Dim fname As String = System.IO.Path.GetFileName(imgpass)
                 Label1.Text = imgpass
                 ' Saves under the startup folder's "gets" subfolder, overwriting any file of the same
                 ' name, with a 1000 ms timeout and no progress dialog. A picture that can't be saved
                 ' shows why in Label1, and the pages go on.
-                My.Computer.Network.DownloadFile(imgpass, Tstr + "\gets\" + fname, "", "", False, 1000, True)
+                My.Computer.Network.DownloadFile(imgpass, Application.StartupPath + "\gets\" + fname, "", "", False, 1000, True)
             Catch ex As Exception
                 Label1.Text = ex.Message
             End Try
